@@ -52,19 +52,17 @@ Partial Public Class MainPage
     End Sub
 
     ''' <summary>
-    ''' Files are copied one at a time. The head index is copied and then dropped, and CopyCompleted
+    ''' Files are copied one at a time. The head index is dropped and then copied, and CopyCompleted
     ''' re-enters here for the next one. Once the list is empty, the list is reloaded so the sync
     ''' icons are refreshed.
     ''' </summary>
     Private Sub StartMoveFiles()
         If ListBoxSelectedIndexes.Count > 0 Then
-            MoveThisFile(ListBoxSelectedIndexes(0))
-            ' MoveThisFile can empty the list on its own. When an overwrite is declined, it
-            ' removes the head and re-enters here, so the list may already be empty when control
-            ' returns.
-            If ListBoxSelectedIndexes.Count > 0 Then
-                ListBoxSelectedIndexes.RemoveAt(0)
-            End If
+            Dim FileIndex As Integer = ListBoxSelectedIndexes(0)
+            ' The head is dropped before it is copied, so a declined overwrite can re-enter here
+            ' at once for the next one.
+            ListBoxSelectedIndexes.RemoveAt(0)
+            MoveThisFile(FileIndex)
         Else
             loadFiles()
             NotifyUser("Tap here to open Office Hub", "The selected files are now available in Office hub")
@@ -88,9 +86,8 @@ Partial Public Class MainPage
 
                     End Try
                 Else
-                    ' A declined overwrite drops this entry and carries on with the next, as if
-                    ' the copy had finished.
-                    ListBoxSelectedIndexes.RemoveAt(0)
+                    ' A declined overwrite carries on with the next entry, as if the copy had
+                    ' finished.
                     CopyCompleted()
                 End If
 
@@ -332,6 +329,7 @@ Partial Public Class MainPage
             newstack2.Children.Add(FileSize)
             newstack1.Children.Add(newstack2)
 
+            AddHandler newstack1.Hold, AddressOf filename_hold
             ListBox.Items.Add(newstack1)
 
         Next
