@@ -269,9 +269,20 @@ Namespace System.Windows.Controls
 
     Public Class TextBox
         Inherits Control
-        Public Property Text As String = ""
+        Private Typed As String = ""
         Public Property SelectionStart As Integer
         Public Property SelectionLength As Integer
+
+        ' New text clears the selection.
+        Public Property Text As String
+            Get
+                Return Typed
+            End Get
+            Set(value As String)
+                Typed = value
+                [Select](0, 0)
+            End Set
+        End Property
 
         Public Sub [Select](start As Integer, length As Integer)
             SelectionStart = start
