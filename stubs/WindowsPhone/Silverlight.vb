@@ -156,7 +156,6 @@ Namespace System.Windows
     End Enum
 
     Public Enum TextWrapping
-        NoWrap
         Wrap
     End Enum
 
