@@ -25,7 +25,7 @@ Namespace WP7RootToolsSDK
         End Function
 
         Public Shared Function GetFolder(phonePath As String) As Folder
-            Return New Folder With {.Name = Path.GetFileName(phonePath.TrimEnd("\"c)), .Path = phonePath}
+            Return New Folder With {.Path = phonePath}
         End Function
 
         Public Shared Sub DeleteFile(phonePath As String)
