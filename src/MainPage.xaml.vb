@@ -83,6 +83,7 @@ Partial Public Class MainPage
                         FileSystem.CopyFileAsync(Files(FileIndex).Path, "\My Documents\" & filename, callback)
                     Catch ex As Exception
                         NotifyUser("Error!", "An error occured, could not copy the file")
+                        CopyCompleted()
 
                     End Try
                 Else
@@ -96,6 +97,7 @@ Partial Public Class MainPage
                     FileSystem.CopyFileAsync(Files(FileIndex).Path, "\My Documents\" & filename, callback)
                 Catch ex As Exception
                     NotifyUser("Error!", "An error occured, could not copy the file")
+                    CopyCompleted()
 
                 End Try
             End If
@@ -127,8 +129,9 @@ Partial Public Class MainPage
     ''' </summary>
     Private Sub StartDelete()
         If ListBoxSelectedIndexes.Count > 0 Then
-            DeleteThisFile(ListBoxSelectedIndexes(0))
+            Dim FileIndex As Integer = ListBoxSelectedIndexes(0)
             ListBoxSelectedIndexes.RemoveAt(0)
+            DeleteThisFile(FileIndex)
         Else
             DeleteARRecord()
             loadFiles()
@@ -579,6 +582,7 @@ Partial Public Class MainPage
             ' "...\IsolatedStore\b.pdf".
             FileSystem.RenameFileAsync(f1.Path, f1.Path.Replace(f1.Name, NewFileName), callback)
         Catch ex As Exception
+            NotifyUser("Invliad file name", "A file name cannot be empty or same as existing files.")
 
         End Try
     End Sub

@@ -31,6 +31,10 @@ Partial Public Class Skydrive
     ''' This holds the file paths waiting to upload. They are taken from the front.
     ''' </summary>
     Dim FilesToTransfer As New List(Of String)
+    ''' <summary>
+    ''' This holds the stream of the file being uploaded, closed when its upload completes.
+    ''' </summary>
+    Dim UploadStream As Stream
     Public Sub New()
         InitializeComponent()
 
@@ -89,6 +93,8 @@ Partial Public Class Skydrive
                 SkydriveFolders.Items.Add(listbx_item)
 
             Next
+        Else
+            System.Windows.MessageBox.Show(e.Error.Message, "error calling API, please try again", System.Windows.MessageBoxButton.OK)
         End If
     End Sub
     Private Sub LoadSkydriveRoot()
@@ -137,7 +143,7 @@ Partial Public Class Skydrive
         Select Case itemtype
             Case "folder"
                 iconbrush.ImageSource = New BitmapImage(New Uri("Images/folder.png", UriKind.Relative))
-            Case "album", "uploadsalbum"
+            Case "album", "uploadalbum"
                 iconbrush.ImageSource = New BitmapImage(New Uri("Images/album.png", UriKind.Relative))
             Case Else
                 iconbrush.ImageSource = New BitmapImage(New Uri("Images/file.png", UriKind.Relative))
@@ -190,6 +196,7 @@ Partial Public Class Skydrive
             openthisfolder()
 
         Else
+            progressbar1.IsIndeterminate = False
             Dim message As String = e.Error.Message
             System.Windows.MessageBox.Show(message, "error calling API, please try again", System.Windows.MessageBoxButton.OK)
         End If
@@ -200,7 +207,6 @@ Partial Public Class Skydrive
 
             ' The page is restored before the name is checked, so every early return leaves it
             ' usable.
-            progressbar1.IsIndeterminate = True
             ContentPanel.Opacity = 1
             TitlePanel.Opacity = 1
 
@@ -227,6 +233,7 @@ Partial Public Class Skydrive
 
             Dim client As New LiveConnectClient(App.Session)
             AddHandler client.PostCompleted, AddressOf client_creatfoler_completed
+            progressbar1.IsIndeterminate = True
             ' Posting a name to the current folder id creates a subfolder inside
             ' App.UploadDestination. On success, that same folder is reloaded.
             client.PostAsync(App.UploadDestination, values)
@@ -297,6 +304,7 @@ Partial Public Class Skydrive
             ' Queued paths are opened through the WP7 Root Tools stream, not through the isolated
             ' store.
             Dim istream As New WP7RootToolsSDK.FileStream(filepath, FileStreamMode.OpenOrCreate)
+            UploadStream = istream
             ' This keeps only the text after the last backslash. A path with no backslash is used
             ' whole.
             Dim filename As String = filepath.Substring(filepath.LastIndexOf("\") + 1)
@@ -433,6 +441,7 @@ Partial Public Class Skydrive
             NotifyUser("Available storage: " + availbytes, "Total storage space: " + totalbytes)
 
         Else
+            System.Windows.MessageBox.Show(e.Error.Message, "error calling API, please try again", System.Windows.MessageBoxButton.OK)
 
 
         End If
@@ -453,6 +462,7 @@ Partial Public Class Skydrive
 
     Private Sub client_UploadCompleted(sender As Object, e As LiveOperationCompletedEventArgs)
         Dim filename As String = CType(e.UserState, String)
+        UploadStream.Close()
         If Not (e.Error Is Nothing) Then
             MessageBox.Show(filename + vbCrLf + e.Error.Message + vbCrLf + "will try upload the rest of the files, if there is any.", "Failed to upload: ", MessageBoxButton.OK)
         End If

@@ -100,6 +100,11 @@ Public Class MainPageTests
         Assert.Equal({Docs("b.pdf")}, Directory.GetFiles(Docs("")))
         Assert.Empty(Directory.GetFiles(Reader("")))
         Assert.DoesNotContain("pdf_icon", LastScreen(output))
+        Put(Reader("c.pdf"), 10)
+        Put(Reader("d.pdf"), 10)
+        File.SetAttributes(Reader("c.pdf"), FileAttributes.ReadOnly)
+        InOrder(Run("select 0", "select 1", "tap delete"), "toast: Error An error occured, could not delete the file.", "toast: Done!")
+        Assert.Equal({Reader("c.pdf")}, Directory.GetFiles(Reader("")))
     End Sub
 
     <Fact>

@@ -55,8 +55,9 @@ Public Class SkydriveTests
         Assert.Equal(File.ReadAllBytes(Reader("B.PDF")), File.ReadAllBytes(Drive("Inbox/B.PDF")))
         Assert.Contains("0  skydrive_pdf_icon.png a (1).pdf" & vbLf & "1  skydrive_pdf_icon.png a.pdf" & vbLf & "2  skydrive_pdf_icon.png B.PDF", LastScreen(output))
         Directory.Delete(Drive("Inbox"), True)
-        InOrder(Run("select 0", "select 1", "tap skydrive", "tap upload", "ok", "ok"), "message: Failed to upload:  | a.pdf", "message: Failed to upload:  | B.PDF")
-        Assert.Contains("toast: Nothing to upload", Run("tap skydrive", "tap upload"))
+        InOrder(Run("select 0", "select 1", "tap skydrive", "ok", "tap upload", "ok", "ok", "ok"), "message: error calling API, please try again | The resource 'folder.Inbox' was not found.",
+                "message: Failed to upload:  | a.pdf", "message: Failed to upload:  | B.PDF")
+        Assert.Contains("toast: Nothing to upload", Run("tap skydrive", "ok", "tap upload"))
     End Sub
 
     <Fact>

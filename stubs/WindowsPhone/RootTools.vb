@@ -37,7 +37,9 @@ Namespace WP7RootToolsSDK
             Dispatcher.BeginInvoke(AddressOf callback.Invoke)
         End Sub
 
+        ' A read-only file can't be deleted, as on the phone.
         Public Shared Sub DeleteFileAsync(phonePath As String, callback As DeleteFileCallBack)
+            If File.GetAttributes(LocalPath(phonePath)).HasFlag(FileAttributes.ReadOnly) Then Throw New UnauthorizedAccessException(phonePath)
             File.Delete(LocalPath(phonePath))
             Dispatcher.BeginInvoke(AddressOf callback.Invoke)
         End Sub
