@@ -384,13 +384,13 @@ Partial Public Class MainPage
 
         ' Render the UI elements to a WriteableBitmap
         Dim viewModelImage As New WriteableBitmap(173, 173)
-        Dim tileRertofm As New ScaleTransform()
-        tileRertofm.ScaleX = 1
-        tileRertofm.ScaleY = 1
+        Dim tileTransform As New ScaleTransform()
+        tileTransform.ScaleX = 1
+        tileTransform.ScaleY = 1
         ' The canvas is rendered first so its background lies under the file name. The scale of 1
         ' leaves the text at its normal size.
         viewModelImage.Render(viewModel, Nothing)
-        viewModelImage.Render(titleTextBlock, tileRertofm)
+        viewModelImage.Render(titleTextBlock, tileTransform)
         ' The rendered elements only reach the bitmap's pixels after Invalidate.
         viewModelImage.Invalidate()
 
@@ -606,13 +606,13 @@ Partial Public Class MainPage
             Else
                 NotifyUser("Invliad file name", "A file name cannot be empty or same as existing files.")
             End If
-            ' Moving focus to the list raises LostFocus on the input box. inputbox_lostfoucs is
+            ' Moving focus to the list raises LostFocus on the input box. inputbox_lostfocus is
             ' what removes the overlay.
             ListBox.Focus()
 
         End If
     End Sub
-    Private Sub inputbox_lostfoucs(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
+    Private Sub inputbox_lostfocus(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
         Dim TextBox As TextBox = DirectCast(sender, TextBox)
         ' The parent is the StackPanel built in rename_click.
         Dim StackPanelToClose As StackPanel = TextBox.Parent
@@ -650,7 +650,7 @@ Partial Public Class MainPage
             InputBox.Select(0, InputBox.Text.LastIndexOf("."))
             InputBox.Opacity = 1
             AddHandler InputBox.KeyDown, AddressOf inputbox_keydown
-            AddHandler InputBox.LostFocus, AddressOf inputbox_lostfoucs
+            AddHandler InputBox.LostFocus, AddressOf inputbox_lostfocus
 
 
 

@@ -158,7 +158,7 @@ Partial Public Class Skydrive
 #Region "create folder"
     ''' <summary>
     ''' This builds the name prompt as an overlay in code and dims the page behind it. The overlay
-    ''' is removed again in inputbox_lostfoucs.
+    ''' is removed again in inputbox_lostfocus.
     ''' </summary>
     Private Sub creat_folder(sender As Object, e As System.EventArgs)
         ApplicationBar.IsVisible = False
@@ -183,14 +183,14 @@ Partial Public Class Skydrive
         inputbox.Opacity = 1
         AddHandler inputbox.KeyDown, AddressOf inputbox_keydown
         AddHandler inputbox.GotFocus, AddressOf inputbox_focus
-        AddHandler inputbox.LostFocus, AddressOf inputbox_lostfoucs
+        AddHandler inputbox.LostFocus, AddressOf inputbox_lostfocus
         sp.Children.Add(inputbox)
         LayoutRoot.Children.Add(sp)
         sp.Opacity = 1
         inputbox.Focus()
 
     End Sub
-    Private Sub client_creatfoler_completed(ByVal sender As Object, ByVal e As LiveOperationCompletedEventArgs)
+    Private Sub client_createfolder_completed(ByVal sender As Object, ByVal e As LiveOperationCompletedEventArgs)
         If e.Error Is Nothing Then
 
             openthisfolder()
@@ -232,7 +232,7 @@ Partial Public Class Skydrive
             values.Add("name", txt)
 
             Dim client As New LiveConnectClient(App.Session)
-            AddHandler client.PostCompleted, AddressOf client_creatfoler_completed
+            AddHandler client.PostCompleted, AddressOf client_createfolder_completed
             progressbar1.IsIndeterminate = True
             ' Posting a name to the current folder id creates a subfolder inside
             ' App.UploadDestination. On success, that same folder is reloaded.
@@ -250,7 +250,7 @@ Partial Public Class Skydrive
         inpubx.SelectAll()
 
     End Sub
-    Private Sub inputbox_lostfoucs(sender As Object, e As System.Windows.RoutedEventArgs)
+    Private Sub inputbox_lostfocus(sender As Object, e As System.Windows.RoutedEventArgs)
         Dim inpubx As TextBox = CType(sender, TextBox)
         Dim pane As StackPanel = CType(inpubx.Parent, StackPanel)
         ContentPanel.Opacity = 1
