@@ -270,7 +270,7 @@ Partial Public Class MainPage
     Private Function IsSynced(ByVal filename As String) As Boolean
         ' A file counts as synced when a file of the same name exists in \My Documents. Contents
         ' are not compared.
-        If FileSystem.FileExists("\My Documents\" + filename) Then Return True Else Return False
+        Return FileSystem.FileExists("\My Documents\" + filename)
 
     End Function
 
@@ -316,11 +316,9 @@ Partial Public Class MainPage
             ' For example, 1,572,864 bytes is over 1,048,576 and shows as "1.50MB". Exactly
             ' 1,048,576 shows as "1,024.00KB", and 512 bytes shows as "0.50KB".
             If FileSizeInDepth > 1024 * 1024 Then
-                Dim FileSizeInDepth_Big As Double = FileSizeInDepth / (1024 * 1024)
-                FileSizeString = FileSizeInDepth_Big.ToString("N2") & "MB"
+                FileSizeString = (FileSizeInDepth / (1024 * 1024)).ToString("N2") & "MB"
             Else
-                Dim FileSizeInDepth_Small As Double = FileSizeInDepth / (1024)
-                FileSizeString = FileSizeInDepth_Small.ToString("N2") & "KB"
+                FileSizeString = (FileSizeInDepth / 1024).ToString("N2") & "KB"
 
             End If
 
@@ -532,9 +530,6 @@ Partial Public Class MainPage
         progressbar1.IsIndeterminate = True
 
 
-        Dim apps As String = "\applications\data\"
-        Dim guid = "A5E85136-E256-4831-9E56-C81F60416281"
-        Dim TransferTaskFolder As String = "\Data\IsolatedStore\Shared\Transfers\"
         Using userStore = IsolatedStorageFile.GetUserStoreForApplication()
             'make sure an empty TransferTask file is Created.
             If userStore.FileExists("TransferTask.txt") Then

@@ -43,8 +43,7 @@ Partial Public Class Skydrive
     Protected Overrides Sub OnNavigatedTo(ByVal e As System.Windows.Navigation.NavigationEventArgs)
         ' The queue is read only on a fresh navigation, not when returning through the back stack,
         ' so a return does not add the paths a second time.
-        Dim Farrived As Boolean = e.NavigationMode = System.Windows.Navigation.NavigationMode.New
-        If Farrived Then
+        If e.NavigationMode = System.Windows.Navigation.NavigationMode.New Then
 
             LoadTransferTask()
         End If
@@ -64,9 +63,7 @@ Partial Public Class Skydrive
             SkydriveFolders.Items.Clear()
 
             ReturnedData = e.Result.Item("data")
-            For Each data As Object In ReturnedData
-                Dim d As New Dictionary(Of String, Object)
-                d = data
+            For Each d As Dictionary(Of String, Object) In ReturnedData
                 Dim t As New TextBlock
                 t.Foreground = New SolidColorBrush(Colors.Black)
                 t.FontSize = 26
@@ -77,9 +74,7 @@ Partial Public Class Skydrive
 
                 Dim listbx_item As New StackPanel
                 listbx_item.Orientation = Orientation.Horizontal
-                Dim txt As String
-
-                txt = d("name").ToString
+                Dim txt As String = d("name").ToString
                 t.Text = txt
                 ' With no dot, LastIndexOf gives -1, so ext is the whole name. The check ignores
                 ' case, so "report.PDF" gets the PDF icon.
@@ -113,12 +108,10 @@ Partial Public Class Skydrive
 
     Private Sub SkydriveFolders_SelectionChanged(sender As Object, e As SelectionChangedEventArgs) Handles SkydriveFolders.SelectionChanged
         If SkydriveFolders.SelectedIndex <> -1 Then
-            Dim d As New Dictionary(Of String, Object)
             ' ReturnedData and the list box are filled in the same order, one item per entry, so
             ' the selected index also indexes the raw entry. Clearing the list fires this handler
             ' with -1, which is skipped above.
-            Dim data As Object = ReturnedData(SkydriveFolders.SelectedIndex)
-            d = data
+            Dim d As Dictionary(Of String, Object) = ReturnedData(SkydriveFolders.SelectedIndex)
             Dim itemtype As String = d("type").ToString
             Select Case itemtype
                 ' Only these kinds become the destination for later uploads and new folders.
@@ -136,7 +129,7 @@ Partial Public Class Skydrive
         End If
 
     End Sub
-    Private Function getIcon(itemtype As String)
+    Private Function getIcon(itemtype As String) As Grid
         Dim iconbrush As New ImageBrush()
 
         iconbrush.Stretch = Stretch.None
@@ -197,8 +190,7 @@ Partial Public Class Skydrive
 
         Else
             progressbar1.IsIndeterminate = False
-            Dim message As String = e.Error.Message
-            System.Windows.MessageBox.Show(message, "error calling API, please try again", System.Windows.MessageBoxButton.OK)
+            System.Windows.MessageBox.Show(e.Error.Message, "error calling API, please try again", System.Windows.MessageBoxButton.OK)
         End If
     End Sub
 
@@ -298,25 +290,19 @@ Partial Public Class Skydrive
             MessageBox.Show("App.Session is Nothing", "you must sign in first", MessageBoxButton.OK)
             Exit Sub
         End If
-        Dim isoStore As IsolatedStorageFile = IsolatedStorageFile.GetUserStoreForApplication()
-        Using (isoStore)
+        ' Queued paths are opened through the WP7 Root Tools stream, not through the isolated
+        ' store.
+        UploadStream = New WP7RootToolsSDK.FileStream(filepath, FileStreamMode.OpenOrCreate)
+        ' This keeps only the text after the last backslash. A path with no backslash is used
+        ' whole.
+        Dim filename As String = filepath.Substring(filepath.LastIndexOf("\") + 1)
 
-            ' Queued paths are opened through the WP7 Root Tools stream, not through the isolated
-            ' store.
-            Dim istream As New WP7RootToolsSDK.FileStream(filepath, FileStreamMode.OpenOrCreate)
-            UploadStream = istream
-            ' This keeps only the text after the last backslash. A path with no backslash is used
-            ' whole.
-            Dim filename As String = filepath.Substring(filepath.LastIndexOf("\") + 1)
-
-            Dim client As New LiveConnectClient(App.Session)
-            AddHandler client.UploadProgressChanged, AddressOf client_UploadProgressChanged
-            AddHandler client.UploadCompleted, AddressOf client_UploadCompleted
-            ' The file name is passed as the user state so the progress and completed handlers can
-            ' show which file they refer to.
-            client.UploadAsync(App.UploadDestination, filename, istream, OverwriteOption.Rename, filename)
-
-        End Using
+        Dim client As New LiveConnectClient(App.Session)
+        AddHandler client.UploadProgressChanged, AddressOf client_UploadProgressChanged
+        AddHandler client.UploadCompleted, AddressOf client_UploadCompleted
+        ' The file name is passed as the user state so the progress and completed handlers can
+        ' show which file they refer to.
+        client.UploadAsync(App.UploadDestination, filename, UploadStream, OverwriteOption.Rename, filename)
 
 
     End Sub
@@ -333,7 +319,7 @@ Partial Public Class Skydrive
             ApplicationTitle.Text = "You need to sign in again."
         End If
     End Sub
-    Private Function getPDFIcon()
+    Private Function getPDFIcon() As Grid
         Dim iconbrush As New ImageBrush()
         iconbrush.Stretch = Stretch.None
         iconbrush.ImageSource = New BitmapImage(New Uri("Images/skydrive_pdf_icon.png", UriKind.Relative))
@@ -398,7 +384,7 @@ Partial Public Class Skydrive
         toast.TextOrientation = Windows.Controls.Orientation.Vertical
         toast.Message = Msg
         toast.Background = New SolidColorBrush(Color.FromArgb(255, 9, 74, 178))
-        toast.Foreground = (New SolidColorBrush(Colors.White))
+        toast.Foreground = New SolidColorBrush(Colors.White)
         ' The toast hides itself after 3 seconds.
         toast.MillisecondsUntilHidden = 3000
         toast.Margin = New Thickness(0, -24, 0, 0)
@@ -430,7 +416,7 @@ Partial Public Class Skydrive
 
             ' 1073741824 is 1024^3 bytes. Free space above it is shown in GB and the rest in MB,
             ' so 524288000 bytes shows "500.00MB".
-            If CDbl(availbytes) > (1073741824) Then
+            If CDbl(availbytes) > 1073741824 Then
                 gbs = (CDbl(availbytes) / 1024 / 1024 / 1024)
                 availbytes = gbs.ToString("N2") + "GB"
             Else
