@@ -71,9 +71,9 @@ Partial Public Class MainPage
     End Sub
 
     Private Sub MoveThisFile(ByVal FileIndex As Integer)
-        Dim f2 As FileSystemEntry = Files(FileIndex)
-        If f2.IsFile Then
-            Dim filename As String = f2.Name
+        Dim entry As FileSystemEntry = Files(FileIndex)
+        If entry.IsFile Then
+            Dim filename As String = entry.Name
             Dim callback As New FileSystem.CopyFileCallBack(AddressOf CopyCompleted)
             If FileSystem.FileExists("\My Documents\" & filename) Then
                 Dim result As MessageBoxResult = MessageBox.Show("is already in \My Documents folder，overwrite？", filename, MessageBoxButton.OKCancel)
@@ -140,9 +140,9 @@ Partial Public Class MainPage
 
     End Sub
     Private Sub DeleteThisFile(ByVal FileIndex As Integer)
-        Dim f2 As FileSystemEntry = Files(FileIndex)
-        Dim CopyInDocuments As String = "\My Documents\" & f2.Name
-        If f2.IsFile Then
+        Dim entry As FileSystemEntry = Files(FileIndex)
+        Dim CopyInDocuments As String = "\My Documents\" & entry.Name
+        If entry.IsFile Then
             Dim callback As New FileSystem.DeleteFileCallBack(AddressOf DeleteCompleted)
             If FileSystem.FileExists(Files(FileIndex).Path) Then
                 Try
@@ -157,7 +157,7 @@ Partial Public Class MainPage
             ' The Office hub copy is found by name only. Any file with the same name in \My
             ' Documents is offered for deletion.
             If FileSystem.FileExists(CopyInDocuments) Then
-                Dim result As MessageBoxResult = MessageBox.Show(f2.Name & ControlChars.CrLf & "has been copied to office hub previously. ", "Delete the copy in Office hub?", MessageBoxButton.OKCancel)
+                Dim result As MessageBoxResult = MessageBox.Show(entry.Name & ControlChars.CrLf & "has been copied to office hub previously. ", "Delete the copy in Office hub?", MessageBoxButton.OKCancel)
                 If result = MessageBoxResult.OK Then
                     Try
                         FileSystem.DeleteFile(CopyInDocuments)
@@ -182,8 +182,8 @@ Partial Public Class MainPage
 
         Dim guid = "BC4F319A-9A9A-DF11-A490-00237DE2DB9E"
 
-        Dim ARFileOpenParms As String = "\Data\IsolatedStore"
-        Dim ARFullPath As String = apps + guid + ARFileOpenParms + "\ARFileOpenParms.xml"
+        Dim ARStoreFolder As String = "\Data\IsolatedStore"
+        Dim ARFullPath As String = apps + guid + ARStoreFolder + "\ARFileOpenParms.xml"
         If FileSystem.FileExists(ARFullPath) Then
             Try
                 FileSystem.DeleteFile(ARFullPath)
@@ -203,8 +203,8 @@ Partial Public Class MainPage
 
         Dim guid = "BC4F319A-9A9A-DF11-A490-00237DE2DB9E"
 
-        Dim ARFileOpenParms As String = "\Data\IsolatedStore"
-        Dim ARFullPath As String = apps + guid + ARFileOpenParms
+        Dim ARStoreFolder As String = "\Data\IsolatedStore"
+        Dim ARFullPath As String = apps + guid + ARStoreFolder
 
         Dim docs As Folder = FileSystem.GetFolder(ARFullPath)
 
@@ -275,22 +275,22 @@ Partial Public Class MainPage
     End Function
 
     Private Sub PopulateListBox()
-        For Each f1 As FileSystemEntry In Files
+        For Each entry As FileSystemEntry In Files
             'create a new stackpanel containing a thumbnail at the left and a stackpanel at the right            
-            Dim newstack1 As New StackPanel()
-            newstack1.Orientation = Orientation.Horizontal
-            newstack1.Margin = New Thickness(0, 0, 0, 10)
-            Dim newimage As New ImageBrush()
-            newimage.ImageSource = New Imaging.BitmapImage(New Uri("Images/pdf_icon.png", UriKind.Relative))
-            newimage.Stretch = Stretch.None
+            Dim ItemPanel As New StackPanel()
+            ItemPanel.Orientation = Orientation.Horizontal
+            ItemPanel.Margin = New Thickness(0, 0, 0, 10)
+            Dim IconBrush As New ImageBrush()
+            IconBrush.ImageSource = New Imaging.BitmapImage(New Uri("Images/pdf_icon.png", UriKind.Relative))
+            IconBrush.Stretch = Stretch.None
             Dim GridContainer As New Grid
             GridContainer.Height = 64
             GridContainer.Width = 64
-            GridContainer.Background = newimage
+            GridContainer.Background = IconBrush
 
-            newstack1.Children.Add(GridContainer)
-            Dim newstack2 As New StackPanel()
-            newstack2.Orientation = Orientation.Vertical
+            ItemPanel.Children.Add(GridContainer)
+            Dim TextPanel As New StackPanel()
+            TextPanel.Orientation = Orientation.Vertical
             Dim newTextBlock As New TextBlock()
             newTextBlock.VerticalAlignment = VerticalAlignment.Top
             newTextBlock.TextWrapping = TextWrapping.Wrap
@@ -299,26 +299,26 @@ Partial Public Class MainPage
             newTextBlock.Foreground = New SolidColorBrush(Colors.Black)
             newTextBlock.Margin = New Thickness(10, 0, 3, 0)
 
-            Dim filename = f1.Name
+            Dim filename = entry.Name
             newTextBlock.Text = filename
             If IsSynced(filename) Then
                 ' Files that have a copy in \My Documents get the sync icon instead of the plain
                 ' one.
-                newimage.ImageSource = New Imaging.BitmapImage(New Uri("Images/Sync_pdf_icon.png", UriKind.Relative))
+                IconBrush.ImageSource = New Imaging.BitmapImage(New Uri("Images/Sync_pdf_icon.png", UriKind.Relative))
 
             End If
 
 
-            newstack2.Children.Add(newTextBlock)
+            TextPanel.Children.Add(newTextBlock)
             Dim FileSize As New TextBlock
-            Dim FileSizeInDepth As Integer = FileSystem.GetFileSize(f1.Path)
+            Dim FileSizeInBytes As Integer = FileSystem.GetFileSize(entry.Path)
             Dim FileSizeString As String
             ' For example, 1,572,864 bytes is over 1,048,576 and shows as "1.50MB". Exactly
             ' 1,048,576 shows as "1,024.00KB", and 512 bytes shows as "0.50KB".
-            If FileSizeInDepth > 1024 * 1024 Then
-                FileSizeString = (FileSizeInDepth / (1024 * 1024)).ToString("N2") & "MB"
+            If FileSizeInBytes > 1024 * 1024 Then
+                FileSizeString = (FileSizeInBytes / (1024 * 1024)).ToString("N2") & "MB"
             Else
-                FileSizeString = (FileSizeInDepth / 1024).ToString("N2") & "KB"
+                FileSizeString = (FileSizeInBytes / 1024).ToString("N2") & "KB"
 
             End If
 
@@ -327,11 +327,11 @@ Partial Public Class MainPage
             FileSize.Foreground = New SolidColorBrush(Colors.Black)
             FileSize.Opacity = 0.6
             FileSize.FontSize = 16
-            newstack2.Children.Add(FileSize)
-            newstack1.Children.Add(newstack2)
+            TextPanel.Children.Add(FileSize)
+            ItemPanel.Children.Add(TextPanel)
 
-            AddHandler newstack1.Hold, AddressOf filename_hold
-            ListBox.Items.Add(newstack1)
+            AddHandler ItemPanel.Hold, AddressOf filename_hold
+            ListBox.Items.Add(ItemPanel)
 
         Next
 
@@ -344,9 +344,9 @@ Partial Public Class MainPage
             Dim tiles = From tile In ShellTile.ActiveTiles
                         Where tile.NavigationUri.ToString().Contains("/TileHandler.xaml?filename=" & FileName)
 
-            Dim FirstOrDefault = tiles.FirstOrDefault()
+            Dim ExistingTile = tiles.FirstOrDefault()
 
-            If FirstOrDefault Is Nothing Then
+            If ExistingTile Is Nothing Then
                 PinThisFile(FileName)
 
             Else
@@ -354,7 +354,7 @@ Partial Public Class MainPage
                 If result = MessageBoxResult.OK Then
                     ' The old tile is deleted before the new one is created, so only one tile
                     ' stays pinned per name.
-                    FirstOrDefault.Delete()
+                    ExistingTile.Delete()
                     PinThisFile(FileName)
 
                 End If
@@ -568,14 +568,14 @@ Partial Public Class MainPage
     Private Sub ChangeFileName(ByVal NewFileName As String)
         ' The file is taken from the selection at the moment Enter is pressed, so the selection
         ' must still be the one made in rename_click.
-        Dim f1 As FileSystemEntry = Files(ListBox.SelectedIndex)
+        Dim entry As FileSystemEntry = Files(ListBox.SelectedIndex)
         Dim callback As New FileSystem.RenameFileCallBack(AddressOf Rename_Completed)
 
         Try
             ' The new path is made by putting the new name in place of the old one within the full
             ' path. For example, "...\IsolatedStore\a.pdf" with "b.pdf" gives
             ' "...\IsolatedStore\b.pdf".
-            FileSystem.RenameFileAsync(f1.Path, f1.Path.Replace(f1.Name, NewFileName), callback)
+            FileSystem.RenameFileAsync(entry.Path, entry.Path.Replace(entry.Name, NewFileName), callback)
         Catch ex As Exception
             NotifyUser("Invliad file name", "A file name cannot be empty or same as existing files.")
 
@@ -622,13 +622,13 @@ Partial Public Class MainPage
         If ListBox.SelectedIndex = -1 Then
             NotifyUser("Oops!", "Please select a file first ;-)")
         Else
-            Dim f2 As FileSystemEntry = Files(ListBox.SelectedIndex)
+            Dim entry As FileSystemEntry = Files(ListBox.SelectedIndex)
             ApplicationBar.IsVisible = False
             ContentPanel.Opacity = 0.1
             Dim CustomMessageBox As New StackPanel
             CustomMessageBox.Background = New SolidColorBrush(Color.FromArgb(255, 220, 20, 60))
             Dim OldFileNameTextBlock As New TextBlock
-            OldFileNameTextBlock.Text = "Old name: " & f2.Name & ControlChars.NewLine & "Please give it a new name:"
+            OldFileNameTextBlock.Text = "Old name: " & entry.Name & ControlChars.NewLine & "Please give it a new name:"
             OldFileNameTextBlock.Foreground = New SolidColorBrush(Colors.White)
             OldFileNameTextBlock.FontSize = 20
             OldFileNameTextBlock.Margin = New Thickness(12, 0, 12, 6)
@@ -639,7 +639,7 @@ Partial Public Class MainPage
             InputBox.FontSize = 28
             InputBox.HorizontalAlignment = HorizontalAlignment.Stretch
             InputBox.VerticalAlignment = VerticalAlignment.Top
-            InputBox.Text = f2.Name
+            InputBox.Text = entry.Name
             ' Every name in Files ends in .pdf, so a dot is always found and only the part before
             ' the extension is selected.
             InputBox.Select(0, InputBox.Text.LastIndexOf("."))

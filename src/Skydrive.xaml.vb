@@ -204,8 +204,8 @@ Partial Public Class Skydrive
 
             ApplicationTitle.Text = "Skydrive: applying changes"
             ApplicationBar.IsVisible = True
-            Dim inptbx As TextBox = CType(sender, TextBox)
-            Dim txt As String = inptbx.Text.Trim
+            Dim inputbox As TextBox = CType(sender, TextBox)
+            Dim txt As String = inputbox.Text.Trim
             If txt = "" Then
                 MessageBox.Show("A folder name can not be empty or the same as an existing folder", "Invalid folder name, try again", System.Windows.MessageBoxButton.OK)
                 Return
@@ -238,13 +238,13 @@ Partial Public Class Skydrive
     ''' Selecting all the text lets the default name be replaced by typing.
     ''' </summary>
     Private Sub inputbox_focus(sender As Object, e As System.Windows.RoutedEventArgs)
-        Dim inpubx As TextBox = CType(sender, TextBox)
-        inpubx.SelectAll()
+        Dim inputbox As TextBox = CType(sender, TextBox)
+        inputbox.SelectAll()
 
     End Sub
     Private Sub inputbox_lostfocus(sender As Object, e As System.Windows.RoutedEventArgs)
-        Dim inpubx As TextBox = CType(sender, TextBox)
-        Dim pane As StackPanel = CType(inpubx.Parent, StackPanel)
+        Dim inputbox As TextBox = CType(sender, TextBox)
+        Dim pane As StackPanel = CType(inputbox.Parent, StackPanel)
         ContentPanel.Opacity = 1
         TitlePanel.Opacity = 1
         ' The parent is the overlay StackPanel built in creat_folder, so removing it closes the

@@ -21,10 +21,10 @@ Partial Public Class TileHandler
         ' Only a fresh navigation from the tile opens the file. Any other mode, such as coming
         ' back by Back, goes to the main page instead of reopening it.
         If e.NavigationMode = System.Windows.Navigation.NavigationMode.New Then
-            Dim Uri As String = System.Net.HttpUtility.UrlDecode(e.Uri.OriginalString)
+            Dim Link As String = System.Net.HttpUtility.UrlDecode(e.Uri.OriginalString)
             ' The 9 skips the text "filename=", so "?filename=a.pdf" yields "a.pdf". The link is
             ' decoded first, so an encoded name is matched as plain text.
-            Dim Filename As String = Uri.Substring(Uri.IndexOf("filename=") + 9)
+            Dim Filename As String = Link.Substring(Link.IndexOf("filename=") + 9)
             OpenFile(Filename)
         Else
             Me.NavigationService.Navigate(New Uri("/MainPage.xaml", UriKind.Relative))
