@@ -21,8 +21,6 @@ End Class
 
 Partial Public Class Skydrive
     Inherits PhoneApplicationPage
-    ' Constructor
-    Dim ListBoxSelectedIndexes As New List(Of Integer)
     ''' <summary>
     ''' This holds the entries from the last listing, in display order.
     ''' </summary>
@@ -35,6 +33,7 @@ Partial Public Class Skydrive
     ''' This holds the stream of the file being uploaded, closed when its upload completes.
     ''' </summary>
     Dim UploadStream As Stream
+    ' Constructor
     Public Sub New()
         InitializeComponent()
 
